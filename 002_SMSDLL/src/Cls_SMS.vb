@@ -313,7 +313,7 @@ ErrorHandler:
                 ' The hex code is left-padded to four digits. For "A", Hex gives "41", Plus is 2,
                 ' and the format "{0:D2}" of 0 gives "00".
                 Plus = 4 - Hex(AscW(uMessage.Substring(i, 1).ToString)).Length
-                c = String.Format("{0:D" & Plus.ToString & "}", 0)
+                c = IIf(Plus > 0, String.Format("{0:D" & Plus.ToString & "}", 0), "")
                 ReturnMessage = ReturnMessage & c & Hex(AscW(uMessage.Substring(i, 1)))
             Next
             C2Unicode = ReturnMessage
@@ -407,11 +407,11 @@ ErrorHandler:
         End Structure
 
         ''' <summary>
-        ''' arr(0) receives the status text and arr(1) the origAddr.
+        ''' arr(0) receives the status text, arr(1) the origAddr and arr(2) the time.
         ''' </summary>
         Public Function ReadXML(ByVal txt As String, Number As String) As Array
             Try
-                Dim arr(1) As String
+                Dim arr(2) As String
                 Dim settings As New System.Xml.XmlReaderSettings()
                 ' A DOCTYPE is allowed, but with no resolver nothing outside the string is loaded.
                 settings.ProhibitDtd = False

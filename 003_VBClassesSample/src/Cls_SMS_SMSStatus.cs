@@ -140,7 +140,7 @@ namespace VBClassesSample
                     string destAddr = "";
                     bool _IV3 = false;
 
-                    _Status = new string[2];
+                    _Status = new string[3];
                     while (_reader.Read())
                     {
                         switch (_reader.NodeType)
@@ -171,7 +171,7 @@ namespace VBClassesSample
                                     // After a match, the first time text writes slot P + 1 and
                                     // returns at once. An origAddr seen after the status moves P,
                                     // and a second origAddr followed by the time would go past the
-                                    // end of the two-element array and throw.
+                                    // end of the three-element array and throw.
                                     if (_TagName == "time" & _IV3 == true)
                                     {
                                         P = P + 1;
