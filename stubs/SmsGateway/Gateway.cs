@@ -103,7 +103,8 @@ namespace SmsGateway
             return null;
         }
 
-        // Each destAddr costs one credit. A binary message is four hex digits a character.
+        // Each destAddr costs one credit. A binary message is four hex digits a character; a plain
+        // one (dcs 0) goes out in the phones' 7-bit alphabet, where a character past U+00FF is "?".
         string Send(Account account, XmlElement batch)
         {
             XmlNodeList destinations = batch.GetElementsByTagName("destAddr");
@@ -115,6 +116,8 @@ namespace SmsGateway
             string message = sms["message"].InnerText;
             if (sms.GetAttribute("binary") == "true")
                 message = Regex.Replace(message, "[0-9A-Fa-f]{4}", hex => ((char)Convert.ToInt32(hex.Value, 16)).ToString());
+            else
+                message = Regex.Replace(message, "[^\\u0000-\\u00FF]", "?");
             List<string> numbers = new List<string>();
             foreach (XmlNode destination in destinations)
             {
