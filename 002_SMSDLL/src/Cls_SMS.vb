@@ -61,7 +61,8 @@ Public Class Cls_SMS
                 Msg_Final = Msg_Final & "<sms" & IIf(IsFlash = True, " msgClass=""0""", " msgClass=""1""") & IIf(MsgIsUnicode = True, " binary=""true"" dcs=""8""", " binary=""false"" dcs=""0""") & ">" & vbCrLf
                 Msg_Final = Msg_Final & "<destAddr><![CDATA[" & correctNumber(DestinationAddress) & "]]></destAddr>" & vbCrLf
                 Msg_Final = Msg_Final & "<origAddr><![CDATA[" & correctNumber(Number) & "]]></origAddr>" & vbCrLf
-                Msg_Final = Msg_Final & "<message><![CDATA[" & Msg & "]]></message>" & vbCrLf
+                ' A "]]>" in plain text is split across two CDATA sections, so it can't end the first.
+                Msg_Final = Msg_Final & "<message><![CDATA[" & Msg.Replace("]]>", "]]]]><![CDATA[>") & "]]></message>" & vbCrLf
                 Msg_Final = Msg_Final & "</sms>" & vbCrLf
                 Msg_Final = Msg_Final & "</smsBatch>"
                 Dim PostData As String = Msg_Final
@@ -196,9 +197,9 @@ ErrorHandler:
                 Dim Result As String = ""
                 Dim Msg As String = Message
                 Dim Lang_Temp As String = ""
-                ' Unlike the single send, this decision rests only on the first character. There
-                ' is no high-byte scan and no numeric check.
-                MsgIsUnicode = Language(C2Unicode(Msg))
+                ' As in the single send, any character above U+00FF makes the message hex-encoded.
+                ' Unlike it, there is no numeric check.
+                MsgIsUnicode = Language(C2Unicode(Msg)) Or Msg.Any(Function(ch) AscW(ch) > 255)
                 Msg = Msg.Replace(vbCr, String.Empty)
                 Msg = IIf(MsgIsUnicode = True, C2Unicode(Msg), Msg)
                 Dim i As Integer
@@ -214,7 +215,7 @@ ErrorHandler:
                     Msg_Final = Msg_Final & "<destAddr><![CDATA[" & correctNumber(DestinationAddress(i)) & "]]></destAddr>" & vbCrLf
                 Next
                 Msg_Final = Msg_Final & "<origAddr><![CDATA[" & correctNumber(Number) & "]]></origAddr>" & vbCrLf
-                Msg_Final = Msg_Final & "<message><![CDATA[" & Msg & "]]></message>" & vbCrLf
+                Msg_Final = Msg_Final & "<message><![CDATA[" & Msg.Replace("]]>", "]]]]><![CDATA[>") & "]]></message>" & vbCrLf
                 Msg_Final = Msg_Final & "</sms>" & vbCrLf
                 Msg_Final = Msg_Final & "</smsBatch>"
                 Dim PostData As String = Msg_Final
@@ -436,11 +437,11 @@ ErrorHandler:
                             End If
                         Case XmlNodeType.Text
                             If CurrentElement = "status" Then
-                                i = i
+                                i = 0
                                 arr(i) = reader.Value
                             End If
                             If CurrentElement = "time" And flag = True Then
-                                i = i + 1
+                                i = 2
                                 arr(i) = reader.Value
                                 Exit Do
                             End If
@@ -457,7 +458,7 @@ ErrorHandler:
                                 End If
                             End If
                             If CurrentElement = "origAddr" Then
-                                i = i + 1
+                                i = 1
                                 arr(i) = reader.Value
                             ElseIf CurrentElement = "message" Then
                                 RMText = reader.Value
@@ -530,6 +531,7 @@ ErrorHandler:
                 tw.Close()
                 Dim sw As New System.IO.StreamReader(req.GetResponse.GetResponseStream)
                 Dim Result As String = sw.ReadToEnd
+                sw.Close()
                 Dim xmlDoc As New System.Xml.XmlDocument
                 xmlDoc.XmlResolver = Nothing
                 xmlDoc.InnerXml = Result

@@ -7,7 +7,7 @@ Public Class Cls_SMSTests
 
     Public Sub New()
         Dim accounts As String = Path.GetTempFileName()
-        File.WriteAllText(accounts, "empty secret LORRANEX 0")
+        File.WriteAllText(accounts, "test4 YOUR_PASSWORD LORRANEX 1000" & vbLf & "empty secret LORRANEX 0")
         Gateway = New Gateway(2062, accounts)
         Gateway.Start()
     End Sub
@@ -24,6 +24,19 @@ Public Class Cls_SMSTests
         Dim wrongPassword As String() = send.SendSMS_Batch("Hello", {"09121234567"}, "10004", "empty", "wrong", Url, "LORRANEX", False)
         Assert.Contains("401", wrongPassword(0))
         Assert.Equal("0", wrongPassword(1))
+    End Sub
+
+    <Fact>
+    Public Sub Sends_EachMessageAsTyped()
+        Dim printed As New StringWriter()
+        Console.SetOut(printed)
+        Dim send As New SMSDLL.Cls_SMS.SMSSend()
+        send.SendSMS_Single("if a[b[0]]>1", "09121234567", "10004", "test4", "YOUR_PASSWORD", Url, "LORRANEX", False)
+        For Each message As String In {"if a[b[0]]>1", "Hi سلام"}
+            send.SendSMS_Batch(message, {"09121234567"}, "10004", "test4", "YOUR_PASSWORD", Url, "LORRANEX", False)
+        Next
+        Assert.Equal({"+989121234567: if a[b[0]]>1", "+989121234567: if a[b[0]]>1", "+989121234567: Hi سلام"},
+                     printed.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
     <Fact>
@@ -50,6 +63,9 @@ Public Class Cls_SMSTests
         Dim report As String = "<report><status>DELIVERED</status><origAddr><![CDATA[+9810004]]></origAddr>" &
             "<destAddr><![CDATA[+989121234567]]></destAddr><time>2026-12-14 10:00</time></report>"
         Assert.Equal({"DELIVERED", "+9810004", "2026-12-14 10:00"}, New SMSDLL.Cls_SMS.SMSStatus().ReadXML(report, "09121234567"))
+        Dim twoEntries As String = report.Replace("<report>", "<report><status>FAILED</status><origAddr><![CDATA[+9810005]]></origAddr>" &
+            "<destAddr><![CDATA[+989351112233]]></destAddr><time>2026-12-14 09:00</time>")
+        Assert.Equal({"DELIVERED", "+9810004", "2026-12-14 10:00"}, New SMSDLL.Cls_SMS.SMSStatus().ReadXML(twoEntries, "09121234567"))
     End Sub
 
     <Fact>
