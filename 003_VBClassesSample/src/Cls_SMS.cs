@@ -3,6 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Net;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
@@ -75,19 +76,18 @@ namespace VBClassesSample
                     // create POST data
                     string strBody = "<?xml version=\"1.0\" encoding=\"UTF-8\"?>" + "\r\n";
                     strBody = strBody + "<!DOCTYPE smsBatch PUBLIC \"-//PERVASIVE//DTD CPAS 1.0//EN\" \"http://www.ubicomp.ir/dtd/Cpas.dtd\">" + "\r\n";
-                    // Company goes into the attributes without escaping, and the batchID attribute
-                    // is written as Company + "+" + batchID. Only the bare batchID is returned to
-                    // the caller.
-                    strBody = strBody + "<smsBatch company=\"" + Company + "\" batchID=\"" + Company + "+" + batchID + "\">" + "\r\n";
+                    // Company goes into the attributes escaped, and the batchID attribute is written
+                    // as Company + "+" + batchID. Only the bare batchID is returned to the caller.
+                    strBody = strBody + "<smsBatch company=\"" + System.Security.SecurityElement.Escape(Company) + "\" batchID=\"" + System.Security.SecurityElement.Escape(Company) + "+" + batchID + "\">" + "\r\n";
 
                     // msgClass 0 marks a flash message and 1 a normal one. dcs 8 with
                     // binary="true" goes with the hex body; dcs 0 goes with plain text.
                     strBody = Convert.ToString(strBody + "<sms" + (Microsoft.VisualBasic.Interaction.IIf(IsFlash, " msgClass=\"0\"", " msgClass=\"1\"")) + (Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, " binary=\"true\" dcs=\"8\"", " binary=\"false\" dcs=\"0\"")) + ">" + "\r\n");
                     strBody = strBody + "<destAddr><![CDATA[" + correctNumber(DestinationAddress) + "]]></destAddr>" + "\r\n";
                     strBody = strBody + "<origAddr><![CDATA[" + correctNumber(Number) + "]]></origAddr>" + "\r\n";
-                    // The body sits in CDATA, so plain text containing "]]>" would end the section
-                    // early and break the XML.
-                    strBody = strBody + "<message><![CDATA[" + Message1 + "]]></message>" + "\r\n";
+                    // The body sits in CDATA, so a "]]>" in plain text is split across two CDATA
+                    // sections, where it can't end the first.
+                    strBody = strBody + "<message><![CDATA[" + Message1.Replace("]]>", "]]]]><![CDATA[>") + "]]></message>" + "\r\n";
                     strBody = strBody + "</sms>" + "\r\n";
                     strBody = strBody + "</smsBatch>";
                     // create POST 
@@ -256,9 +256,9 @@ namespace VBClassesSample
                     string Message1 = Message;
                     string m_ContentUCS2 = "";
                     bool _IsUnicode = false;
-                    // Only the first character decides Unicode here. The per-byte scan and numeric
-                    // check used by SendSMS_Single are not applied.
-                    _IsUnicode = Language(C2Unicode(Message1));
+                    // As in SendSMS_Single, any character above U+00FF decides Unicode. Its numeric
+                    // check is not applied.
+                    _IsUnicode = Language(C2Unicode(Message1)) || Message1.Any(ch => ch > 255);
                     Message1 = Message1.Replace("\r", string.Empty);
                     Message1 = Convert.ToString((Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, C2Unicode(Message1), Message1)));
                     string batchID = Strings.Trim(Strings.Format(Microsoft.VisualBasic.DateAndTime.Now, "yyyyMMddHHmmss")) + Convert.ToString(Math.Round(Microsoft.VisualBasic.VBMath.Rnd() * 999));
@@ -266,7 +266,7 @@ namespace VBClassesSample
                     // create POST data
                     string strBody = "<?xml version=\"1.0\" encoding=\"UTF-8\"?>" + "\r\n";
                     strBody = strBody + "<!DOCTYPE smsBatch PUBLIC \"-//PERVASIVE//DTD CPAS 1.0//EN\" \"http://www.ubicomp.ir/dtd/Cpas.dtd\">" + "\r\n";
-                    strBody = strBody + "<smsBatch company=\"" + Company + "\" batchID=\"" + Company + "+" + batchID + "\">" + "\r\n";
+                    strBody = strBody + "<smsBatch company=\"" + System.Security.SecurityElement.Escape(Company) + "\" batchID=\"" + System.Security.SecurityElement.Escape(Company) + "+" + batchID + "\">" + "\r\n";
                     strBody = Convert.ToString(strBody + "<sms" + (Microsoft.VisualBasic.Interaction.IIf(IsFlash, " msgClass=\"0\"", " msgClass=\"1\"")) + (Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, " binary=\"true\" dcs=\"8\"", " binary=\"false\" dcs=\"0\"")) + ">" + "\r\n");
                     // All recipients share a single <sms> element: one destAddr per number, then
                     // one origAddr and one message.
@@ -275,7 +275,7 @@ namespace VBClassesSample
                         strBody = strBody + "<destAddr><![CDATA[" + correctNumber(DestinationAddress[iIndex]) + "]]></destAddr>" + "\r\n";
                     }
                     strBody = strBody + "<origAddr><![CDATA[" + correctNumber(Number) + "]]></origAddr>" + "\r\n";
-                    strBody = strBody + "<message><![CDATA[" + Message1 + "]]></message>" + "\r\n";
+                    strBody = strBody + "<message><![CDATA[" + Message1.Replace("]]>", "]]]]><![CDATA[>") + "]]></message>" + "\r\n";
                     strBody = strBody + "</sms>" + "\r\n";
                     strBody = strBody + "</smsBatch>";
                     // create POST

@@ -33,15 +33,13 @@ namespace VBClassesSample
                     req.Headers.Add("authorization", "Basic " + Base64Encode(userName + ":" + password));
 
                     StreamWriter req_writer = new StreamWriter(req.GetRequestStream());
-                    // Company is put into the attribute without escaping, so a quote in it
-                    // produces invalid XML.
-                    req_writer.Write("<?xml version=\"1.0\"?> \r\n" + "<getUserBalance company=\"" + Company + "\"/>");
+                    req_writer.Write("<?xml version=\"1.0\"?> \r\n" + "<getUserBalance company=\"" + System.Security.SecurityElement.Escape(Company) + "\"/>");
                     req_writer.Flush();
                     req_writer.Close();
 
-                    // The response stream is never closed.
                     StreamReader tempStreamReader= new StreamReader(req.GetResponse().GetResponseStream());
                     string strBody = tempStreamReader.ReadToEnd();
+                    tempStreamReader.Close();
 
                     XmlDocument doc = new XmlDocument();
                     doc.XmlResolver = null; // Prevent XXE Attack

@@ -39,8 +39,8 @@ namespace VBClassesSample
                     // create POST data
                     strBody = "<?xml version=\"1.0\"?>" + "\r\n";
                     strBody = strBody + "<!DOCTYPE smsStatusPoll PUBLIC \"-//PERVASIVE//DTD CPAS 1.0//EN\" \"http://www.pervasive.ir/dtd/Cpas.dtd\" []>" + "\r\n";
-                    strBody = strBody + "<smsStatusPoll company=\"" + Company + "\" >" + "\r\n";
-                    strBody = strBody + "<batch batchID=\"" + Batch + "\" />" + "\r\n";
+                    strBody = strBody + "<smsStatusPoll company=\"" + System.Security.SecurityElement.Escape(Company) + "\" >" + "\r\n";
+                    strBody = strBody + "<batch batchID=\"" + System.Security.SecurityElement.Escape(Batch) + "\" />" + "\r\n";
                     strBody = strBody + "</smsStatusPoll>";
 
                     // create POST data
@@ -162,19 +162,17 @@ namespace VBClassesSample
                                 {
                                     if (_TagName == "status")
                                     {
-                                        P = P;
+                                        P = 0;
                                         // Status always goes into slot 0. A later status
                                         // overwrites it.
                                         _Status[P] = _reader.Value;
                                     }
 
-                                    // After a match, the first time text writes slot P + 1 and
-                                    // returns at once. An origAddr seen after the status moves P,
-                                    // and a second origAddr followed by the time would go past the
-                                    // end of the three-element array and throw.
+                                    // After a match, the first time text writes slot 2 and
+                                    // returns at once.
                                     if (_TagName == "time" & _IV3 == true)
                                     {
-                                        P = P + 1;
+                                        P = 2;
                                         _Status[P] = _reader.Value;
                                         return _Status;
                                     }
@@ -201,7 +199,7 @@ namespace VBClassesSample
 
                                     if (_TagName == "origAddr")
                                     {
-                                        P = P + 1;
+                                        P = 1;
                                         _Status[P] = _reader.Value;
                                     }
                                     else if (_TagName == "message")

@@ -59,6 +59,19 @@ public class Cls_SMSTests : IDisposable
     }
 
     [Fact]
+    public void Sends_EachMessageAsTyped()
+    {
+        StringWriter printed = new StringWriter();
+        Console.SetOut(printed);
+        Cls_SMS.SMSSend send = new Cls_SMS.SMSSend();
+        send.SendSMS_Single("if a[b[0]]>1", "09121234567", "10004", "test4", "YOUR_PASSWORD", Url, "LORRANEX", false);
+        foreach (string message in new[] { "if a[b[0]]>1", "Hi سلام" })
+            send.SendSMS_Batch(message, new[] { "09121234567" }, "10004", "test4", "YOUR_PASSWORD", Url, "LORRANEX", false);
+        Assert.Equal(new[] { "+989121234567: if a[b[0]]>1", "+989121234567: if a[b[0]]>1", "+989121234567: Hi سلام" },
+            printed.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries));
+    }
+
+    [Fact]
     public void Refusals_GiveTheReasonTheErrorOrFalse()
     {
         Assert.Equal("Not enough credit: 0 left, 2 needed", SendBatch("empty", "secret")[0]);
@@ -82,6 +95,9 @@ public class Cls_SMSTests : IDisposable
         string report = "<report><status>DELIVERED</status><origAddr><![CDATA[+9810004]]></origAddr>"
             + "<destAddr><![CDATA[+989121234567]]></destAddr><time>2026-12-14 10:00</time></report>";
         Assert.Equal(new[] { "DELIVERED", "+9810004", "2026-12-14 10:00" }, new Cls_SMS.SMSStatus().ReadXML(report, "09121234567"));
+        string twoEntries = report.Replace("<report>", "<report><status>FAILED</status><origAddr><![CDATA[+9810005]]></origAddr>"
+            + "<destAddr><![CDATA[+989351112233]]></destAddr><time>2026-12-14 09:00</time>");
+        Assert.Equal(new[] { "DELIVERED", "+9810004", "2026-12-14 10:00" }, new Cls_SMS.SMSStatus().ReadXML(twoEntries, "09121234567"));
     }
 
     [Fact]
