@@ -186,7 +186,6 @@ ErrorHandler:
             End If
         End Function
 
-        '###################### DllFunction2
         Public Function SendSMS_Batch(ByVal Message As String, ByVal DestinationAddress() As String, ByVal Number As String, _
                                       ByVal userName As String, ByVal password As String, ByVal IP_Send As String, ByVal Company As String, ByVal IsFlash As Boolean) As String()
             Try
@@ -427,7 +426,7 @@ ErrorHandler:
                 Dim i As Integer = 0
                 Do While reader.Read
                     Select Case reader.NodeType
-                        Case XmlNodeType.Element     ' Display the text in each element.
+                        Case XmlNodeType.Element
                             CurrentElement = reader.Name
                             If reader.HasAttributes Then
                                 Do While reader.MoveToNextAttribute ' Read attributes.

@@ -310,7 +310,6 @@ namespace VBClassesSample
                         arrResult[0] = "OK";
                     else
                     {
-                        // cdata[
                         try
                         {
                             int xx;
@@ -400,7 +399,6 @@ namespace VBClassesSample
 
                     result = result + CharVal + Conversion.Hex(Strings.AscW(uMessage.Substring(i, 1)));
                 }
-                // Unicode Hex Generator function
                 return result;
             }
 

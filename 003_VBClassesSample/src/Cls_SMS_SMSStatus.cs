@@ -184,7 +184,6 @@ namespace VBClassesSample
                                 {
                                     if (_TagName == "destAddr")
                                     {
-                                        // ONLY As +98 #################################
                                         if (_reader.Value != "+98" + Number.Substring(1))
                                         {
                                             // Here break leaves only the switch, so a non-matching
