@@ -10,7 +10,7 @@ Public Class Cls_SMS
                                        ByVal userName As String, ByVal password As String, ByVal IP_Send As String, ByVal Company As String, ByVal IsFlash As Boolean) As System.Array
             Try
                 Dim i As Integer
-                Dim iMsgClass As Integer
+                Dim MaxChars As Integer
                 Dim BatchID As String
                 Dim Msg_Final_Arr() As String
                 Dim Lang As String
@@ -28,13 +28,13 @@ Public Class Cls_SMS
                 ' while U+0633 gives 33 06.
                 For i = 1 To arr.GetLength(0) - 1 Step 2
                     If arr(i) <> 0 Then
-                        iMsgClass = 70
+                        MaxChars = 70
                         Exit For
                     Else
-                        iMsgClass = 160
+                        MaxChars = 160
                     End If
                 Next
-                If iMsgClass = 70 Then MsgIsUnicode = True
+                If MaxChars = 70 Then MsgIsUnicode = True
                 ' A message that starts with a positive number is also sent hex-encoded, even if
                 ' it is plain ASCII.
                 If Val(Msg) > 0 Then MsgIsUnicode = True
@@ -240,17 +240,17 @@ ErrorHandler:
                     RetArr(0) = "OK"
                 Else
                     Try
-                        Dim IndexCheck As Object
-                        Dim IndexCheck2 As Object
+                        Dim CdataStart As Object
+                        Dim CdataEnd As Object
                         Dim ValueString As Object
 
                         ' The error text is taken between the first "CDATA[" and the first "]]".
-                        ' InStr is 1-based and Substring is 0-based, so start = IndexCheck + 6 -
-                        ' 1. For "x<![CDATA[ERR]]>": IndexCheck = 5, IndexCheck2 = 14, start = 10,
+                        ' InStr is 1-based and Substring is 0-based, so start = CdataStart + 6 -
+                        ' 1. For "x<![CDATA[ERR]]>": CdataStart = 5, CdataEnd = 14, start = 10,
                         ' length = 14 - 5 - 6 = 3, which gives "ERR".
-                        IndexCheck = InStr(Result2, "CDATA[", CompareMethod.Text)
-                        IndexCheck2 = InStr(Result2, "]]", CompareMethod.Text)
-                        ValueString = Result2.Substring(IndexCheck + "CDATA[".Length - 1, IndexCheck2 - IndexCheck - "CDATA[".Length)
+                        CdataStart = InStr(Result2, "CDATA[", CompareMethod.Text)
+                        CdataEnd = InStr(Result2, "]]", CompareMethod.Text)
+                        ValueString = Result2.Substring(CdataStart + "CDATA[".Length - 1, CdataEnd - CdataStart - "CDATA[".Length)
                         RetArr(0) = ValueString
                     Catch ex As Exception
                         ' If either marker is missing, Substring throws and the raw response is
@@ -379,12 +379,12 @@ ErrorHandler:
                 Dim root As XmlElement = xmlDoc.DocumentElement
                 Dim Counter As Integer = 0
                 Dim curnode As XmlNode
-                Dim reader As XmlNode
+                Dim node As XmlNode
                 ' Each grandchild of the root becomes one entry. Its first child is the number and
                 ' its second the status. The array grows by one per entry and stays Nothing if
                 ' there are none.
-                For Each reader In root.ChildNodes
-                    For Each curnode In reader.ChildNodes
+                For Each node In root.ChildNodes
+                    For Each curnode In node.ChildNodes
                         If StatusArray Is Nothing Then
                             ReDim Preserve StatusArray(0)
                         Else
@@ -422,7 +422,7 @@ ErrorHandler:
                 Dim RN As String = ""
                 Dim RMCount As String = ""
                 Dim RMText As String = ""
-                Dim flag As Boolean = False
+                Dim NumberFound As Boolean = False
                 Dim i As Integer = 0
                 Do While reader.Read
                     Select Case reader.NodeType
@@ -439,7 +439,7 @@ ErrorHandler:
                                 i = 0
                                 arr(i) = reader.Value
                             End If
-                            If CurrentElement = "time" And flag = True Then
+                            If CurrentElement = "time" And NumberFound = True Then
                                 i = 2
                                 arr(i) = reader.Value
                                 Exit Do
@@ -449,7 +449,7 @@ ErrorHandler:
                                 ' Number is compared with its first character replaced by "+98".
                                 ' For example, "09120000000" matches "+989120000000".
                                 If reader.Value = "+98" & Number.Substring(1) Then
-                                    flag = True
+                                    NumberFound = True
                                 Else
                                     ' A non-matching destAddr skips the origAddr and message
                                     ' checks for that node.
@@ -535,9 +535,9 @@ ErrorHandler:
                 xmlDoc.XmlResolver = Nothing
                 xmlDoc.InnerXml = Result
                 Dim root As System.Xml.XmlElement = xmlDoc.DocumentElement
-                Dim reader As System.Xml.XmlNode
-                For Each reader In root.ChildNodes
-                    Result = reader.InnerText
+                Dim node As System.Xml.XmlNode
+                For Each node In root.ChildNodes
+                    Result = node.InnerText
                     Exit For
                 Next
                 Return Result

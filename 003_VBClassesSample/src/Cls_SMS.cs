@@ -29,7 +29,7 @@ namespace VBClassesSample
                 Array funcResult = null;
                 try
                 {
-                    int cmax = 0;
+                    int maxChars = 0;
 
                     string batchID;
                     string[] _ArrResult = new string[2];
@@ -49,15 +49,15 @@ namespace VBClassesSample
                     {
                         if (arr1[i] != 0)
                         {
-                            cmax = 70;
+                            maxChars = 70;
                             break;
                         }
                         else
                         {
-                            cmax = 160;
+                            maxChars = 160;
                         }
                     }
-                    if (cmax == 70)
+                    if (maxChars == 70)
                         _IsUnicode = true;
                     // Text that Val reads as a positive number, such as "12abc", is also sent as
                     // hex. Val stops at the first non-numeric character.
@@ -147,16 +147,16 @@ namespace VBClassesSample
                 try
                 {
                     int P;
-                    string qqqq;
+                    string result;
                     int max;
 
                     string Content1 = Content;
-                    qqqq = "";
+                    result = "";
                     for (P = 1, max = Strings.Len(Content1); P <= max; P += 1)
                     {
-                        qqqq = qqqq + Strings.Format(Strings.AscW(Strings.Mid(Content1, P, 1)), "X4");
+                        result = result + Strings.Format(Strings.AscW(Strings.Mid(Content1, P, 1)), "X4");
                     }
-                    funcResult = qqqq;
+                    funcResult = result;
                 }
                 catch (Exception ex)
                 {
@@ -177,17 +177,17 @@ namespace VBClassesSample
                 string funcResult = null;
                 try
                 {
-                    string qqqq;
+                    string result;
                     long P;
                     long max;
 
                     string Content1 = Content;
-                    qqqq = "";
+                    result = "";
                     for (P = 1L, max = Strings.Len(Content1); P <= max; P += 4L)
                     {
-                        qqqq = qqqq + Convert.ToString(Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4)))));
+                        result = result + Convert.ToString(Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4)))));
                     }
-                    funcResult = qqqq;
+                    funcResult = result;
                 }
                 catch (Exception ex)
                 {
@@ -312,15 +312,15 @@ namespace VBClassesSample
                     {
                         try
                         {
-                            int xx;
-                            int fm;
-                            // InStr is 1-based, so xx + 6 - 1 is the 0-based index just after
-                            // "CDATA[". The length fm - xx - 6 reaches up to the first "]]". If
-                            // either marker is missing, Substring throws and the whole reply is
-                            // kept instead.
-                            xx = Strings.InStr(strBody, "CDATA[", CompareMethod.Text);
-                            fm = Strings.InStr(strBody, "]]", CompareMethod.Text);
-                            ServerResult = strBody.Substring(Convert.ToInt32(xx + "CDATA[".Length - 1), Convert.ToInt32(fm - xx - "CDATA[".Length));
+                            int cdataStart;
+                            int cdataEnd;
+                            // InStr is 1-based, so cdataStart + 6 - 1 is the 0-based index just
+                            // after "CDATA[". The length cdataEnd - cdataStart - 6 reaches up to
+                            // the first "]]". If either marker is missing, Substring throws and the
+                            // whole reply is kept instead.
+                            cdataStart = Strings.InStr(strBody, "CDATA[", CompareMethod.Text);
+                            cdataEnd = Strings.InStr(strBody, "]]", CompareMethod.Text);
+                            ServerResult = strBody.Substring(Convert.ToInt32(cdataStart + "CDATA[".Length - 1), Convert.ToInt32(cdataEnd - cdataStart - "CDATA[".Length));
                             arrResult[0] = Convert.ToString(ServerResult);
                         }
                         catch (Exception ex)

@@ -86,7 +86,7 @@ namespace VBClassesSample
                     int variable = 0;
                     foreach (XmlNode node in root.ChildNodes)
                     {
-                        foreach (XmlNode node1 in node.ChildNodes)
+                        foreach (XmlNode curnode in node.ChildNodes)
                         {
                             if (StatusBuff == null)
                             {
@@ -98,8 +98,8 @@ namespace VBClassesSample
                                 // order across every status node.
                                 Array.Resize(ref StatusBuff, StatusBuff.GetLength(0) + 1);
                             }
-                            StatusBuff[StatusBuff.GetLength(0) - 1].ReceiveNumber = node1.ChildNodes[0].InnerText;
-                            StatusBuff[StatusBuff.GetLength(0) - 1].DeliveryStatus = node1.ChildNodes[1].InnerText;
+                            StatusBuff[StatusBuff.GetLength(0) - 1].ReceiveNumber = curnode.ChildNodes[0].InnerText;
+                            StatusBuff[StatusBuff.GetLength(0) - 1].DeliveryStatus = curnode.ChildNodes[1].InnerText;
                         }
                         variable = variable + 1;
                     }
@@ -138,7 +138,7 @@ namespace VBClassesSample
                     string _TagName = "";
                     string nbody = "";
                     string destAddr = "";
-                    bool _IV3 = false;
+                    bool _NumberFound = false;
 
                     _Status = new string[3];
                     while (_reader.Read())
@@ -170,7 +170,7 @@ namespace VBClassesSample
 
                                     // After a match, the first time text writes slot 2 and
                                     // returns at once.
-                                    if (_TagName == "time" & _IV3 == true)
+                                    if (_TagName == "time" & _NumberFound == true)
                                     {
                                         P = 2;
                                         _Status[P] = _reader.Value;
@@ -192,7 +192,7 @@ namespace VBClassesSample
                                         }
                                         else
                                         {
-                                            _IV3 = true;
+                                            _NumberFound = true;
                                         }
                                     }
 
@@ -264,17 +264,17 @@ namespace VBClassesSample
                 string funcResult = null;
                 try
                 {
-                    string qqqq;
+                    string result;
                     long P;
                     long max;
 
                     string Content1 = Content;
-                    qqqq = "";
+                    result = "";
                     for (P = 1L, max = Strings.Len(Content1); P <= max; P += 4L)
                     {
-                        qqqq = qqqq + Convert.ToString(Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4)))));
+                        result = result + Convert.ToString(Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4)))));
                     }
-                    funcResult = qqqq;
+                    funcResult = result;
                 }
                 catch (Exception ex)
                 {
