@@ -13,7 +13,6 @@ Public Class Cls_SMS
                 Dim MaxChars As Integer
                 Dim BatchID As String
                 Dim Msg_Final_Arr() As String
-                Dim Lang As String
                 Dim Msg_Final As String
                 Dim Msg As String
                 Dim MsgIsUnicode As Boolean = False
@@ -47,7 +46,6 @@ Public Class Cls_SMS
                 ' "0041".
                 Msg = IIf(MsgIsUnicode = True, C2Unicode(Msg), Msg)
 
-                Lang = ""
                 ' The batch ID is a 14-digit timestamp followed by a random number from 0 to 999
                 ' with no padding, so it is 15 to 17 characters long.
                 BatchID = Trim(Format(Now, "yyyyMMddHHmmss")) & CInt(Rnd() * (999))
@@ -65,7 +63,6 @@ Public Class Cls_SMS
                 Msg_Final = Msg_Final & "<message><![CDATA[" & Msg.Replace("]]>", "]]]]><![CDATA[>") & "]]></message>" & vbCrLf
                 Msg_Final = Msg_Final & "</sms>" & vbCrLf
                 Msg_Final = Msg_Final & "</smsBatch>"
-                Dim PostData As String = Msg_Final
                 Dim req As System.Net.WebRequest = System.Net.WebRequest.Create(IP_Send)
                 req.Method = "POST"
                 req.ContentType = "text/xml"
@@ -74,7 +71,7 @@ Public Class Cls_SMS
                 req.Headers.Add("authorization", "Basic " & Base64Encode(userName & ":" & password))
                 Dim reqst As Stream = req.GetRequestStream
                 Dim tw As New StreamWriter(reqst)
-                tw.Write(PostData)
+                tw.Write(Msg_Final)
                 tw.Flush()
                 tw.Close()
                 reqst.Close()
@@ -193,9 +190,7 @@ ErrorHandler:
                 Dim RetArr() As String = New String(1) {"False", 0}
                 Dim BatchID As String
                 Dim MsgIsUnicode As Boolean
-                Dim Result As String = ""
                 Dim Msg As String = Message
-                Dim Lang_Temp As String = ""
                 ' As in the single send, any character above U+00FF makes the message hex-encoded.
                 ' Unlike it, there is no numeric check.
                 MsgIsUnicode = Language(C2Unicode(Msg)) Or Msg.Any(Function(ch) AscW(ch) > 255)
@@ -217,45 +212,44 @@ ErrorHandler:
                 Msg_Final = Msg_Final & "<message><![CDATA[" & Msg.Replace("]]>", "]]]]><![CDATA[>") & "]]></message>" & vbCrLf
                 Msg_Final = Msg_Final & "</sms>" & vbCrLf
                 Msg_Final = Msg_Final & "</smsBatch>"
-                Dim PostData As String = Msg_Final
                 Dim req As System.Net.WebRequest = System.Net.WebRequest.Create(IP_Send)
                 req.Method = "POST"
                 req.ContentType = "text/xml"
                 req.Headers.Add("authorization", "Basic " & Base64Encode(userName & ":" & password))
                 Dim reqst As Stream = req.GetRequestStream
                 Dim tw As New StreamWriter(reqst)
-                tw.Write(PostData)
+                tw.Write(Msg_Final)
                 tw.Flush()
                 tw.Close()
                 reqst.Close()
                 Dim resp As System.Net.WebResponse = req.GetResponse
                 Dim rest As Stream = resp.GetResponseStream
                 Dim sw As New StreamReader(rest)
-                Dim Result2 As String = sw.ReadToEnd
+                Dim Result As String = sw.ReadToEnd
                 sw.Close()
                 rest.Close()
                 resp.Close()
 
-                If InStr(Result2, "CHECK_OK", CompareMethod.Text) > 0 Then
+                If InStr(Result, "CHECK_OK", CompareMethod.Text) > 0 Then
                     RetArr(0) = "OK"
                 Else
                     Try
-                        Dim CdataStart As Object
-                        Dim CdataEnd As Object
-                        Dim ValueString As Object
+                        Dim CdataStart As Integer
+                        Dim CdataEnd As Integer
+                        Dim ValueString As String
 
                         ' The error text is taken between the first "CDATA[" and the first "]]".
                         ' InStr is 1-based and Substring is 0-based, so start = CdataStart + 6 -
                         ' 1. For "x<![CDATA[ERR]]>": CdataStart = 5, CdataEnd = 14, start = 10,
                         ' length = 14 - 5 - 6 = 3, which gives "ERR".
-                        CdataStart = InStr(Result2, "CDATA[", CompareMethod.Text)
-                        CdataEnd = InStr(Result2, "]]", CompareMethod.Text)
-                        ValueString = Result2.Substring(CdataStart + "CDATA[".Length - 1, CdataEnd - CdataStart - "CDATA[".Length)
+                        CdataStart = InStr(Result, "CDATA[", CompareMethod.Text)
+                        CdataEnd = InStr(Result, "]]", CompareMethod.Text)
+                        ValueString = Result.Substring(CdataStart + "CDATA[".Length - 1, CdataEnd - CdataStart - "CDATA[".Length)
                         RetArr(0) = ValueString
                     Catch ex As Exception
                         ' If either marker is missing, Substring throws and the raw response is
                         ' returned instead.
-                        RetArr(0) = Result2
+                        RetArr(0) = Result
                     End Try
                 End If
 
@@ -266,7 +260,7 @@ ErrorHandler:
             Catch ex As Exception
                 ' On any failure, the result is {exception message, "0"}.
                 Dim err(1) As String
-                err(0) = ex.Message.ToString
+                err(0) = ex.Message
                 err(1) = 0
                 Return err
             End Try
@@ -312,7 +306,7 @@ ErrorHandler:
             For i = 0 To Len(uMessage) - 1
                 ' The hex code is left-padded to four digits. For "A", Hex gives "41", Plus is 2,
                 ' and the format "{0:D2}" of 0 gives "00".
-                Plus = 4 - Hex(AscW(uMessage.Substring(i, 1).ToString)).Length
+                Plus = 4 - Hex(AscW(uMessage.Substring(i, 1))).Length
                 c = IIf(Plus > 0, String.Format("{0:D" & Plus.ToString & "}", 0), "")
                 ReturnMessage = ReturnMessage & c & Hex(AscW(uMessage.Substring(i, 1)))
             Next
@@ -350,14 +344,13 @@ ErrorHandler:
                 PostData = PostData & "<batch batchID=""" & Batch & """ />" & vbCrLf
                 PostData = PostData & "</smsStatusPoll>"
 
-                Dim PostData1 As String = PostData
                 Dim req As System.Net.WebRequest = System.Net.WebRequest.Create(IP_Send)
                 req.Method = "POST"
                 req.ContentType = "text/xml"
                 req.Headers.Add("authorization", "Basic " & Base64Encode(userName & ":" & password))
                 Dim reqst As Stream = req.GetRequestStream
                 Dim tw As New StreamWriter(reqst)
-                tw.Write(PostData1)
+                tw.Write(PostData)
                 tw.Flush()
                 tw.Close()
                 reqst.Close()
@@ -377,7 +370,6 @@ ErrorHandler:
                 xmlDoc.InnerXml = Result_Final
                 Dim StatusArray() As STC_SMSStatus = Nothing
                 Dim root As XmlElement = xmlDoc.DocumentElement
-                Dim Counter As Integer = 0
                 Dim curnode As XmlNode
                 Dim node As XmlNode
                 ' Each grandchild of the root becomes one entry. Its first child is the number and
@@ -393,7 +385,6 @@ ErrorHandler:
                         StatusArray(StatusArray.GetLength(0) - 1).ReceiveNumber = curnode.ChildNodes(0).InnerText
                         StatusArray(StatusArray.GetLength(0) - 1).DeliveryStatus = curnode.ChildNodes(1).InnerText
                     Next
-                    Counter += 1
                 Next
                 Return StatusArray
             Catch ex As Exception
@@ -419,29 +410,22 @@ ErrorHandler:
                 Dim reader As System.Xml.XmlReader
                 reader = XmlReader.Create(New StringReader(txt), settings)
                 Dim CurrentElement As String = ""
-                Dim RN As String = ""
-                Dim RMCount As String = ""
                 Dim RMText As String = ""
                 Dim NumberFound As Boolean = False
-                Dim i As Integer = 0
                 Do While reader.Read
                     Select Case reader.NodeType
                         Case XmlNodeType.Element
                             CurrentElement = reader.Name
                             If reader.HasAttributes Then
                                 Do While reader.MoveToNextAttribute ' Read attributes.
-                                    If CurrentElement = "batch" Then
-                                    End If
                                 Loop
                             End If
                         Case XmlNodeType.Text
                             If CurrentElement = "status" Then
-                                i = 0
-                                arr(i) = reader.Value
+                                arr(0) = reader.Value
                             End If
                             If CurrentElement = "time" And NumberFound = True Then
-                                i = 2
-                                arr(i) = reader.Value
+                                arr(2) = reader.Value
                                 Exit Do
                             End If
                         Case XmlNodeType.CDATA
@@ -457,8 +441,7 @@ ErrorHandler:
                                 End If
                             End If
                             If CurrentElement = "origAddr" Then
-                                i = 1
-                                arr(i) = reader.Value
+                                arr(1) = reader.Value
                             ElseIf CurrentElement = "message" Then
                                 RMText = reader.Value
                             End If
