@@ -1,10 +1,8 @@
 #region "Imports namespaces"
 using System;
-using System.Collections.Generic;
 using System.Net;
 using System.IO;
 using System.Linq;
-using System.Windows.Forms;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 #endregion
@@ -39,8 +37,7 @@ namespace VBClassesSample
                     // when the first character's high byte is not "00". An empty message makes
                     // Language throw, which leads to the null return.
                     _IsUnicode = Language(C2Unicode(Message1));
-                    string Content2 = Message1;
-                    byte[] arr1 = System.Text.Encoding.Unicode.GetBytes(Content2);
+                    byte[] arr1 = System.Text.Encoding.Unicode.GetBytes(Message1);
 
                     // UTF-16LE stores each character low byte first, so the odd indexes hold the
                     // high bytes. Any nonzero high byte means a character outside Latin-1 and
@@ -68,7 +65,6 @@ namespace VBClassesSample
                     // character, so "A" is sent as "0041". IIf evaluates both branches, so
                     // C2Unicode always runs even when the plain text is kept.
                     Message1 = Convert.ToString((Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, C2Unicode(Message1), Message1)));
-                    string ContentUCS2 = "";
                     // The batch ID is a 14-digit local timestamp followed by 0 to 999 from Rnd. It
                     // has no padding, so its length varies, and two sends in the same second can
                     // produce the same ID.
@@ -82,7 +78,7 @@ namespace VBClassesSample
 
                     // msgClass 0 marks a flash message and 1 a normal one. dcs 8 with
                     // binary="true" goes with the hex body; dcs 0 goes with plain text.
-                    strBody = Convert.ToString(strBody + "<sms" + (Microsoft.VisualBasic.Interaction.IIf(IsFlash, " msgClass=\"0\"", " msgClass=\"1\"")) + (Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, " binary=\"true\" dcs=\"8\"", " binary=\"false\" dcs=\"0\"")) + ">" + "\r\n");
+                    strBody = strBody + "<sms" + Microsoft.VisualBasic.Interaction.IIf(IsFlash, " msgClass=\"0\"", " msgClass=\"1\"") + Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, " binary=\"true\" dcs=\"8\"", " binary=\"false\" dcs=\"0\"") + ">" + "\r\n";
                     strBody = strBody + "<destAddr><![CDATA[" + correctNumber(DestinationAddress) + "]]></destAddr>" + "\r\n";
                     strBody = strBody + "<origAddr><![CDATA[" + correctNumber(Number) + "]]></origAddr>" + "\r\n";
                     // The body sits in CDATA, so a "]]>" in plain text is split across two CDATA
@@ -91,7 +87,6 @@ namespace VBClassesSample
                     strBody = strBody + "</sms>" + "\r\n";
                     strBody = strBody + "</smsBatch>";
                     // create POST 
-                    string postData = strBody;
                     WebRequest req = WebRequest.Create(IP_Send);
                     req.Method = "POST";
                     req.ContentType = "text/xml";
@@ -104,7 +99,7 @@ namespace VBClassesSample
                     // With no encoding given, StreamWriter writes UTF-8, which matches the
                     // declaration in the first line of the body.
                     var writer = new StreamWriter(requestStream);
-                    writer.Write(postData);
+                    writer.Write(strBody);
                     writer.Flush();
                     writer.Close();
                     requestStream.Close();
@@ -185,7 +180,7 @@ namespace VBClassesSample
                     result = "";
                     for (P = 1L, max = Strings.Len(Content1); P <= max; P += 4L)
                     {
-                        result = result + Convert.ToString(Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4)))));
+                        result = result + Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4))));
                     }
                     funcResult = result;
                 }
@@ -251,10 +246,9 @@ namespace VBClassesSample
                 {
                     string[] arrResult = new string[2];
                     arrResult[0] = "False";
-                    arrResult[1] = Convert.ToString(0);
+                    arrResult[1] = "0";
                     string ServerResult = "";
                     string Message1 = Message;
-                    string m_ContentUCS2 = "";
                     bool _IsUnicode = false;
                     // As in SendSMS_Single, any character above U+00FF decides Unicode. Its numeric
                     // check is not applied.
@@ -267,7 +261,7 @@ namespace VBClassesSample
                     string strBody = "<?xml version=\"1.0\" encoding=\"UTF-8\"?>" + "\r\n";
                     strBody = strBody + "<!DOCTYPE smsBatch PUBLIC \"-//PERVASIVE//DTD CPAS 1.0//EN\" \"http://www.ubicomp.ir/dtd/Cpas.dtd\">" + "\r\n";
                     strBody = strBody + "<smsBatch company=\"" + System.Security.SecurityElement.Escape(Company) + "\" batchID=\"" + System.Security.SecurityElement.Escape(Company) + "+" + batchID + "\">" + "\r\n";
-                    strBody = Convert.ToString(strBody + "<sms" + (Microsoft.VisualBasic.Interaction.IIf(IsFlash, " msgClass=\"0\"", " msgClass=\"1\"")) + (Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, " binary=\"true\" dcs=\"8\"", " binary=\"false\" dcs=\"0\"")) + ">" + "\r\n");
+                    strBody = strBody + "<sms" + Microsoft.VisualBasic.Interaction.IIf(IsFlash, " msgClass=\"0\"", " msgClass=\"1\"") + Microsoft.VisualBasic.Interaction.IIf(_IsUnicode, " binary=\"true\" dcs=\"8\"", " binary=\"false\" dcs=\"0\"") + ">" + "\r\n";
                     // All recipients share a single <sms> element: one destAddr per number, then
                     // one origAddr and one message.
                     for (int iIndex = 0; iIndex <= DestinationAddress.GetLength(0) - 1; iIndex++)
@@ -279,7 +273,6 @@ namespace VBClassesSample
                     strBody = strBody + "</sms>" + "\r\n";
                     strBody = strBody + "</smsBatch>";
                     // create POST
-                    string postData = strBody;
 
                     WebRequest req = WebRequest.Create(IP_Send);
                     req.Method = "POST";
@@ -290,7 +283,7 @@ namespace VBClassesSample
                     // Send request
                     Stream requestStream = req.GetRequestStream();
                     var writer = new StreamWriter(requestStream);
-                    writer.Write(postData);
+                    writer.Write(strBody);
                     writer.Flush();
                     writer.Close();
 
@@ -320,8 +313,8 @@ namespace VBClassesSample
                             // whole reply is kept instead.
                             cdataStart = Strings.InStr(strBody, "CDATA[", CompareMethod.Text);
                             cdataEnd = Strings.InStr(strBody, "]]", CompareMethod.Text);
-                            ServerResult = strBody.Substring(Convert.ToInt32(cdataStart + "CDATA[".Length - 1), Convert.ToInt32(cdataEnd - cdataStart - "CDATA[".Length));
-                            arrResult[0] = Convert.ToString(ServerResult);
+                            ServerResult = strBody.Substring(cdataStart + "CDATA[".Length - 1, cdataEnd - cdataStart - "CDATA[".Length);
+                            arrResult[0] = ServerResult;
                         }
                         catch (Exception ex)
                         {
@@ -335,8 +328,8 @@ namespace VBClassesSample
                 catch (Exception ex)
                 {
                     string[] arrResult = new string[2];
-                    arrResult[0] = ex.Message.ToString();
-                    arrResult[1] = Convert.ToString(0);
+                    arrResult[0] = ex.Message;
+                    arrResult[1] = "0";
                     funcResult = arrResult;
                 }
                 finally
@@ -394,7 +387,7 @@ namespace VBClassesSample
 
                 for (i = 0; i <= Strings.Len(uMessage) - 1; i++)
                 {
-                    LenCh = 4 - Conversion.Hex(Strings.AscW(uMessage.Substring(i, 1).ToString())).Length;
+                    LenCh = 4 - Conversion.Hex(Strings.AscW(uMessage.Substring(i, 1))).Length;
                     CharVal = LenCh > 0 ? string.Format("{0:D" + LenCh.ToString() + "}", 0) : string.Empty;
 
                     result = result + CharVal + Conversion.Hex(Strings.AscW(uMessage.Substring(i, 1)));

@@ -43,8 +43,6 @@ namespace VBClassesSample
                     strBody = strBody + "<batch batchID=\"" + System.Security.SecurityElement.Escape(Batch) + "\" />" + "\r\n";
                     strBody = strBody + "</smsStatusPoll>";
 
-                    // create POST data
-                    string postData = strBody;
 
                     WebRequest req = WebRequest.Create(IP_Send);
                     req.Method = "POST";
@@ -54,7 +52,7 @@ namespace VBClassesSample
                     // POST data
                     Stream requestStream = req.GetRequestStream();
                     var writer = new StreamWriter(requestStream);
-                    writer.Write(postData);
+                    writer.Write(strBody);
                     writer.Flush();
                     writer.Close();
 
@@ -83,7 +81,6 @@ namespace VBClassesSample
                     StatusBuff = null;
 
                     XmlElement root = doc.DocumentElement;
-                    int variable = 0;
                     foreach (XmlNode node in root.ChildNodes)
                     {
                         foreach (XmlNode curnode in node.ChildNodes)
@@ -101,7 +98,6 @@ namespace VBClassesSample
                             StatusBuff[StatusBuff.GetLength(0) - 1].ReceiveNumber = curnode.ChildNodes[0].InnerText;
                             StatusBuff[StatusBuff.GetLength(0) - 1].DeliveryStatus = curnode.ChildNodes[1].InnerText;
                         }
-                        variable = variable + 1;
                     }
                     funcResult = StatusBuff;
                 }
@@ -126,8 +122,6 @@ namespace VBClassesSample
                 string[] _Status = null;
                 try
                 {
-                    int P = 0;
-
                     XmlReaderSettings _settings = new XmlReaderSettings();
                     // DTDs are allowed because the replies carry a DOCTYPE. Only the null resolver
                     // stops external entities from being fetched.
@@ -137,7 +131,6 @@ namespace VBClassesSample
 
                     string _TagName = "";
                     string nbody = "";
-                    string destAddr = "";
                     bool _NumberFound = false;
 
                     _Status = new string[3];
@@ -162,18 +155,16 @@ namespace VBClassesSample
                                 {
                                     if (_TagName == "status")
                                     {
-                                        P = 0;
                                         // Status always goes into slot 0. A later status
                                         // overwrites it.
-                                        _Status[P] = _reader.Value;
+                                        _Status[0] = _reader.Value;
                                     }
 
                                     // After a match, the first time text writes slot 2 and
                                     // returns at once.
                                     if (_TagName == "time" & _NumberFound == true)
                                     {
-                                        P = 2;
-                                        _Status[P] = _reader.Value;
+                                        _Status[2] = _reader.Value;
                                         return _Status;
                                     }
 
@@ -198,8 +189,7 @@ namespace VBClassesSample
 
                                     if (_TagName == "origAddr")
                                     {
-                                        P = 1;
-                                        _Status[P] = _reader.Value;
+                                        _Status[1] = _reader.Value;
                                     }
                                     else if (_TagName == "message")
                                         nbody = _reader.Value;
@@ -272,7 +262,7 @@ namespace VBClassesSample
                     result = "";
                     for (P = 1L, max = Strings.Len(Content1); P <= max; P += 4L)
                     {
-                        result = result + Convert.ToString(Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4)))));
+                        result = result + Strings.ChrW((int)Math.Round(Conversion.Val("&h" + Strings.Mid(Content1, (int)P, 4))));
                     }
                     funcResult = result;
                 }
