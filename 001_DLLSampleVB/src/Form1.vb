@@ -9,8 +9,7 @@ Public Class Form1
 
     Private Sub btn_SendSingle_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_SendSingle.Click
         Dim sender_number As New Cls_SMS.SMSSend()
-        Dim Value(2) As String
-        Value = sender_number.SendSMS_Single(txtMessage.Text, txtMobile.Text, txtNumber.Text, txtUsername.Text, txtPassword.Text, txtIPAddress.Text, txtCompany.Text, chkFlash.Checked)
+        Dim Value() As String = sender_number.SendSMS_Single(txtMessage.Text, txtMobile.Text, txtNumber.Text, txtUsername.Text, txtPassword.Text, txtIPAddress.Text, txtCompany.Text, chkFlash.Checked)
         lblBatchId.Text = Value(1)
         lblReturnValue.Text = Value(0)
     End Sub
@@ -20,10 +19,7 @@ Public Class Form1
         ' Parts are not trimmed, so "a, b" keeps a leading space. Empty text yields one empty
         ' receiver.
         Dim Receivers As String() = txtMobile.Text.Split(",")
-        Dim Value(2) As String
-        Dim reces(Receivers.Count) As String
-        reces = Receivers.ToArray
-        Value = sender_group.SendSMS_Batch(txtMessage.Text, Receivers, txtNumber.Text, txtUsername.Text, txtPassword.Text, txtIPAddress.Text, txtCompany.Text, chkFlash.Checked)
+        Dim Value() As String = sender_group.SendSMS_Batch(txtMessage.Text, Receivers, txtNumber.Text, txtUsername.Text, txtPassword.Text, txtIPAddress.Text, txtCompany.Text, chkFlash.Checked)
         lblBatchId.Text = Value(1)
         lblReturnValue.Text = Value(0)
     End Sub
