@@ -273,7 +273,6 @@ namespace VBClassesSample
                     strBody = strBody + "</sms>" + "\r\n";
                     strBody = strBody + "</smsBatch>";
                     // create POST
-
                     WebRequest req = WebRequest.Create(IP_Send);
                     req.Method = "POST";
                     req.ContentType = "text/xml";

@@ -43,7 +43,6 @@ namespace VBClassesSample
                     strBody = strBody + "<batch batchID=\"" + System.Security.SecurityElement.Escape(Batch) + "\" />" + "\r\n";
                     strBody = strBody + "</smsStatusPoll>";
 
-
                     WebRequest req = WebRequest.Create(IP_Send);
                     req.Method = "POST";
                     req.ContentType = "text/xml";
